@@ -51,5 +51,19 @@ check "the page shows test.xml HTML-encoded" grep -q '&lt;Diagram&gt;' <(curl -s
 rm "$site/test.xml"
 check "the field is empty without test.xml" grep -q 'name="serializedDiagram"[^>]*></textarea>' <(curl -s "$page")
 
+# 004: GetLinks.aspx, which answers the WebCrawler client
+serve 004_WebCrawler/web 18081 WebCrawlerTestPage.html
+links() { # URL: GetLinks.aspx's status line and answer for URL
+	curl -s -w '%{http_code}' -G --data-urlencode "url=$1" http://127.0.0.1:18081/GetLinks.aspx
+}
+cat > "$tmp/18081/links.html" <<'HTML'
+<a href="http://one.example/a">one</a> <A HREF=https://two.example:8443/b>two</A>
+<a href="http://one.example/c">one again</a> <a href="/relative">here</a> <a href="ftp://three.example/">ftp</a>
+HTML
+check "each linked http or https host is answered once" \
+	test "$(links http://127.0.0.1:18081/links.html)" = "$(printf 'one.example\ntwo.example\n200')"
+check "a page that can't be downloaded gives an empty answer with status 200" \
+	test "$(links http://127.0.0.1:1/)" = 200
+
 echo "$passed passed, $failed failed"
 [ "$failed" -eq 0 ]
