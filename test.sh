@@ -53,7 +53,7 @@ check "the field is empty without test.xml" grep -q 'name="serializedDiagram"[^>
 
 # 004: GetLinks.aspx, which answers the WebCrawler client
 serve 004_WebCrawler/web 18081 WebCrawlerTestPage.html
-links() { # URL: GetLinks.aspx's status line and answer for URL
+links() { # URL: GetLinks.aspx's answer for URL, followed by its status code
 	curl -s -w '%{http_code}' -G --data-urlencode "url=$1" http://127.0.0.1:18081/GetLinks.aspx
 }
 cat > "$tmp/18081/links.html" <<'HTML'
