@@ -35,7 +35,7 @@ http {
 	}
 }
 CONF
-(cd "$dir" && exec fastcgi-mono-server4 /applications=/:"$dir" /socket=unix:"$run/mono.sock") &
+fastcgi-mono-server4 /applications=/:"$dir" /socket=unix:"$run/mono.sock" &
 mono=$!
 nginx -e "$run/error.log" -c "$run/nginx.conf" &
 web=$!

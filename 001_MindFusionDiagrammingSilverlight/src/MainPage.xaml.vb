@@ -73,7 +73,7 @@ Partial Public Class MainPage
 
         ' On failure this returns before resizing, so the view is not refitted.
         If Not layout.Arrange(diagram) Then
-            System.Windows.MessageBox.Show("The layout failed.\nMake sure that the nodes in the layout have specified levels. Also make sure that no link connects nodes from the same level.", "Hierarchical Layout", MessageBoxButton.OK)
+            System.Windows.MessageBox.Show("The layout failed." & vbLf & "Make sure that the nodes in the layout have specified levels. Also make sure that no link connects nodes from the same level.", "Hierarchical Layout", MessageBoxButton.OK)
             Return
         End If
 

@@ -15,6 +15,8 @@ namespace SaveLoadSample.Web
 	/// </remarks>
 	public class SaveLoadSampleTestPage : System.Web.UI.Page
 	{
+		static readonly object exportLock = new object();
+
 		protected void Page_Load(System.Object sender, System.EventArgs e)
 		{
 			if (IsPostBack)
@@ -27,15 +29,18 @@ namespace SaveLoadSample.Web
 					Diagram diagram = new Diagram();
 					diagram.LoadFromString(xml);
 				
-					// encode in PDF
-					PdfExporter pdfExporter = new PdfExporter();
-					// Relative file names resolve against the process working directory, not the
-					// page folder.
-					pdfExporter.Export(diagram, "Diagram.pdf");
+					// Both files go to the page folder; the lock keeps a concurrent post from
+					// writing them at the same time.
+					lock (exportLock)
+					{
+						// encode in PDF
+						PdfExporter pdfExporter = new PdfExporter();
+						pdfExporter.Export(diagram, Server.MapPath("Diagram.pdf"));
 
-					// encode in PNG
-					Image image = diagram.CreateImage();
-					image.Save("Diagram.png");
+						// encode in PNG
+						using (Image image = diagram.CreateImage())
+							image.Save(Server.MapPath("Diagram.png"));
+					}
 				}
 			}
 		}

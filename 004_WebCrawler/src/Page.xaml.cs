@@ -81,7 +81,7 @@ namespace WebCrawler
 			referer.Brush = Brushes.Red;
 			var webClient = new WebClient();
 			webClient.DownloadStringCompleted +=
-				(s, e) => Parse(e.Result);
+				(s, e) => Parse(e.Error == null ? e.Result : "");
 			string param = HttpUtility.UrlEncode(addr);
 			Uri uri = new Uri(HtmlPage.Document.DocumentUri,
 				"GetLinks.aspx?url=" + param);
