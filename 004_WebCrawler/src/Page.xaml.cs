@@ -94,8 +94,7 @@ namespace WebCrawler
 		{
 			var time = DateTime.Now;
 
-			string[] splitted = links.Split('\n');
-			foreach (string site in splitted)
+			foreach (string site in links.Split('\n'))
 			{
 				if (site.Length == 0)
 					continue;
